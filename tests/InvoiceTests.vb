@@ -35,7 +35,11 @@ Public Class InvoiceTests
             Assert.Equal({"My neighbour's car", "Bentley", "Black, with leather upholstry", "1", "10000000", "10000000"}, rows(1))
             Assert.Equal({"My neighbour's Dog", "BullDog", "Black, would go well with the Bentley color", "1", "10000", "10000"}, rows(2))
             Assert.Equal(3, rows.Count)
-            Assert.Equal({"Note: [$HtmlToken$]"}, body.Where(Function(text) text.Contains("[$")))
+            Assert.Empty(body.Where(Function(text) text.Contains("[$")))
+            Dim note = main.Document.Body.Descendants(Of Paragraph)().Single(Function(paragraph) paragraph.InnerText = "Note: Html text that replaced a token")
+            Assert.Equal({"Note: |", "Html |bold", "text|bold italic", " that replaced a token|bold"},
+                         note.Elements(Of Run)().Where(Function(run) run.InnerText <> "").Select(Function(run) run.InnerText & "|" &
+                             If(run.RunProperties?.Bold Is Nothing, "", "bold") & If(run.RunProperties?.Italic Is Nothing, "", " italic")))
             Assert.Equal({"Header Content"}, Texts(main.HeaderParts.Single().Header))
             Assert.Equal({"Footer Content"}, Texts(main.FooterParts.Single().Footer))
         End Using

@@ -38,7 +38,7 @@ Namespace Token
         Friend Function replace(token As String, value As String, occurrence As Integer?) As Text
             Dim seen = 0
             Dim result As Text = Nothing
-            For Each paragraph In roots.SelectMany(Function(root) root.Descendants(Of Paragraph)()).ToList()
+            For Each paragraph In roots.SelectMany(Function(root) root.Descendants(Of Paragraph)())
                 Dim from = 0
                 Do
                     Dim texts = paragraph.Descendants(Of Text)().ToList()
