@@ -33,11 +33,10 @@ Namespace Token
 
         ''' <summary>
         ''' Replaces the occurrence-th (from 0) of the token's occurrences, or every one where occurrence is Nothing,
-        ''' and gives the Text element where the last value now starts.
+        ''' and gives the Text element where that one value now starts.
         ''' </summary>
         Friend Function replace(token As String, value As String, occurrence As Integer?) As Text
             Dim seen = 0
-            Dim result As Text = Nothing
             For Each paragraph In roots.SelectMany(Function(root) root.Descendants(Of Paragraph)())
                 Dim from = 0
                 Do
@@ -46,14 +45,14 @@ Namespace Token
                     If start < 0 Then Exit Do
                     from = start + token.Length
                     If occurrence Is Nothing OrElse seen = occurrence Then
-                        result = put(texts, start, token.Length, value)
-                        If occurrence IsNot Nothing Then Return result
+                        Dim first = put(texts, start, token.Length, value)
+                        If occurrence IsNot Nothing Then Return first
                         from = start + value.Length
                     End If
                     seen += 1
                 Loop
             Next
-            Return result
+            Return Nothing
         End Function
 
         ''' <summary>Finds the token, from the start delimiter to the next end delimiter, at or after from.</summary>
